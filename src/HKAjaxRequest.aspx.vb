@@ -25,7 +25,7 @@ Public Class HKAjaxRequest
             Try
                 Select Case Request("ReqType")
                     Case "Outlet-NameSelection"
-                        SetOutLet(Request("OutCode"))
+                        Response.Write(SetOutLet(Request("OutCode")))
                     Case "NS-BedStatus"
 
                         Dim _NsCode As String = ""
@@ -371,7 +371,7 @@ Public Class HKAjaxRequest
         Try
             Dim _Html As New StringBuilder
             Select Case LegendType.ToUpper.Trim
-                Case "BSsd"
+                Case "BS"
                     _Html.AppendLine("<div class='occupied Legend LGShadow'>Occupied</div>  ")
                     _Html.AppendLine("<div class='Multiple Legend LGShadow'>Multiple Occupancy</div>   ")
                     _Html.AppendLine("<div class='Discharged Legend LGShadow'> Discharged</div>        ")

@@ -1,6 +1,7 @@
 Namespace ASP
 Partial Public Class hk_hkajaxrequest_aspx
     Inherits HKAjaxRequest
+    Implements System.Web.SessionState.IRequiresSessionState
 
     Private Shared __initialized As Boolean
     Private Shared __fileDependencies As Object

@@ -1,0 +1,5 @@
+Namespace Cylaza.Sysatro.CAS.Domain
+    ''' <summary>A facility of the hospital.</summary>
+    Public Class FacilityDto
+    End Class
+End Namespace
