@@ -1,15 +1,14 @@
 #!/usr/bin/env bash
 # Starts the site on http://127.0.0.1:8080/ : PostgreSQL with db/schema.sql loaded, the build of src/,
-# Mono's ASP.NET FastCGI server on 127.0.0.1:9000 and nginx in front of it. Stop it with: bash start.sh stop
+# Mono's ASP.NET FastCGI server on 127.0.0.1:9000 and nginx in front of it. Stop it with: bash start.sh stop (a new start stops the last one first)
 set -e
 cd "$(dirname "$0")"
 root=$PWD
 run=/tmp/backend-site
-if [ "$1" = stop ]; then
-  [ -f $run/nginx.pid ] && kill "$(cat $run/nginx.pid)" || true
-  [ -f $run/mono.pid ] && kill "$(cat $run/mono.pid)" || true
-  exit 0
-fi
+for pid in $run/nginx.pid $run/mono.pid; do
+  [ -f $pid ] && { kill "$(cat $pid)" 2>/dev/null || true; rm -f $pid; sleep 1; }
+done
+[ "${1:-}" = stop ] && exit 0
 mkdir -p $run
 service postgresql start
 su postgres -c "psql -q -tc \"SELECT 1 FROM pg_roles WHERE rolname='backend'\" | grep -q 1 || psql -q -c \"CREATE ROLE backend LOGIN PASSWORD 'backend'\""
@@ -34,7 +33,7 @@ http {
   }
 }
 EOT
-MONO_IOMAP=all nohup fastcgi-mono-server4 /applications=/:$root/src /socket=tcp:127.0.0.1:9000 > $run/mono.log 2>&1 &
+nohup fastcgi-mono-server4 /applications=/:$root/src /socket=tcp:127.0.0.1:9000 > $run/mono.log 2>&1 &
 echo $! > $run/mono.pid
 nginx -c $run/nginx.conf
 for i in $(seq 60); do
