@@ -1,12 +1,8 @@
 Namespace Cylaza.Sysatro.CAS.Core
     ''' <summary>Functions the pages share: the site's log file and date conversion.</summary>
     Public Class GenFunction
-        ''' <summary>The log file of the site: App_Data/HKLog.txt under its root.</summary>
-        Public Shared ReadOnly Property LogFile As String
-            Get
-                Return Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "App_Data", "HKLog.txt")
-            End Get
-        End Property
+        ' The log file of the site.
+        Private Shared ReadOnly LogFile As String = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "App_Data", "HKLog.txt")
 
         Public Sub AddToLogFile(ByVal message As String, Optional ByVal ex As Exception = Nothing)
             Directory.CreateDirectory(Path.GetDirectoryName(LogFile))
