@@ -255,7 +255,7 @@ Public Class HKAjaxRequest
                     Exit Sub
                 End If
             Else
-                DateTime.TryParseExact(Date.Now, "dd/MM/yyyy", CultureInfo.InvariantCulture, DateTimeStyles.AdjustToUniversal, testDate)
+                DateTime.TryParseExact(Date.Now.ToString("dd/MM/yyyy", CultureInfo.InvariantCulture), "dd/MM/yyyy", CultureInfo.InvariantCulture, DateTimeStyles.AdjustToUniversal, testDate)
 
             End If
 
@@ -624,7 +624,7 @@ Public Class HKAjaxRequest
                 Exit Sub
             End If
         Else
-            DateTime.TryParseExact(Date.Now, "dd/MM/yyyy", CultureInfo.InvariantCulture, DateTimeStyles.AdjustToUniversal, formDate)
+            DateTime.TryParseExact(Date.Now.ToString("dd/MM/yyyy", CultureInfo.InvariantCulture), "dd/MM/yyyy", CultureInfo.InvariantCulture, DateTimeStyles.AdjustToUniversal, formDate)
         End If
 
         Try
@@ -1799,7 +1799,7 @@ Public Class HKAjaxRequest
                     Exit Sub
                 End If
             Else
-                targetIsValid = DateTime.TryParseExact(Date.Now, "dd/MM/yyyy", CultureInfo.InvariantCulture, DateTimeStyles.AdjustToUniversal, targetDate)
+                targetIsValid = DateTime.TryParseExact(Date.Now.ToString("dd/MM/yyyy", CultureInfo.InvariantCulture), "dd/MM/yyyy", CultureInfo.InvariantCulture, DateTimeStyles.AdjustToUniversal, targetDate)
 
             End If
             _HospitalSettingsDto = _SettingsBLL.GetHospitalSettings

@@ -92,6 +92,11 @@ Public Class BedStatusTests
     End Sub
 
     <Fact>
+    Public Sub BoardWithoutDateShowsTodaysEmployees()
+        Assert.Contains("B-02 </label><br/><label class='Employee EmployeeBedno' >ANNA SMITH</label>", Site.Page("ReqType=NS-BedStatus&NsCode=NS2&showEmp=true"))
+    End Sub
+
+    <Fact>
     Public Sub DateNotInDayMonthYearIsRefused()
         Assert.Contains("Worng Date Format!", Site.Page("ReqType=NS-BedStatus&showEmp=true&ShowDate=2026-12-16"))
         Assert.Contains("Worng Date Format!", Site.Page("ReqType=RoomDisplay&nsCode=NS1&showEmp=true&ShowDate=16.12.2026"))
