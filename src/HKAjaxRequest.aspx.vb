@@ -244,6 +244,7 @@ Public Class HKAjaxRequest
         Dim checkoutNotR As Integer
         Dim reqCount As Integer
         Dim fumigationn As Integer
+        Dim notReady As Integer
         Dim renovation As Integer
 
         Try
@@ -265,6 +266,7 @@ Public Class HKAjaxRequest
             i = 0
             renovation = 0
             fumigationn = 0
+            notReady = 0
             checkoutNotR = 0
             available = 0
             reqCount = 0
@@ -314,7 +316,7 @@ Public Class HKAjaxRequest
                             occupAloc = "style='color:black ! important'"
                         Case "N"
                             BcStatus = "NotReady"
-                            checkoutNotR = checkoutNotR + 1
+                            notReady = notReady + 1
                         Case "F"
                             BcStatus = "Fumigation"
                             fumigationn = fumigationn + 1
@@ -335,7 +337,7 @@ Public Class HKAjaxRequest
                         Dim dtLoc As New DataTable
                         Dim _EmpList As String = ""
                         Dim _EmpFinal As String = ""
-                        dtLoc = _HouseKeepingBll.GetEmployeBasedLocPlanDetail("AND HK_DUTYPLANDETL.BD_CODE='" & orow("BD_CODE").ToString.Trim & "' and HK_DUTYPLANDETL.DPD_SDATE=to_date('" & testDate & "','dd/MM/yyyy')")
+                        dtLoc = _HouseKeepingBll.GetEmployeBasedLocPlanDetail("AND HK_DUTYPLANDETL.BD_CODE='" & orow("BD_CODE").ToString.Trim & "' and HK_DUTYPLANDETL.DPD_SDATE=to_date('" & testDate.ToString("dd/MM/yyyy", CultureInfo.InvariantCulture) & "','dd/MM/yyyy')")
                         For Each _RowLos As DataRow In dtLoc.Rows
                             _EmpList = _EmpList & _RowLos("EMC_NAME").ToString.Trim & ","
                         Next
@@ -349,7 +351,7 @@ Public Class HKAjaxRequest
 
                     BcStatus = ""
                 Next
-                mSB.AppendLine("<input type='hidden' class='hidreq' value='" & reqCount & "' />" & "<input type='hidden' class='hidOncle' value='" & checkoutNotR & "' />" & "<input type='hidden' class='hidAvai' value='" & available & "' />" & "<input type='hidden' class='hidNotR' value='" & fumigationn & "' />")
+                mSB.AppendLine("<input type='hidden' class='hidreq' value='" & reqCount & "' />" & "<input type='hidden' class='hidOncle' value='" & checkoutNotR & "' />" & "<input type='hidden' class='hidAvai' value='" & available & "' />" & "<input type='hidden' class='hidNotR' value='" & notReady & "' />")
                 mSB.AppendLine("</div>")
             Else
                 mSB.AppendLine("<div style='color: white;'><label>Currently No Bed is In this Nursing Station</label></div> ")
@@ -1491,7 +1493,7 @@ Public Class HKAjaxRequest
             mSb.AppendLine("</div>")
             mSb.AppendLine("</div>")
             mSb.AppendLine("    </div>        ")
-            mSb.AppendLine("<div id='BottomSaveDiv' class='class='LGBorder LGShadow'>")
+            mSb.AppendLine("<div id='BottomSaveDiv' class='LGBorder LGShadow'>")
             mSb.AppendLine("<input type='button' tabindex='18' title='Save Duty Plan' accesskey='s' style='width:126px;height:30px;top:-4px;' id='btnSaveDutyPlan' value='SaveDutyPlan[Alt+S]' class='NewButton'>")
             mSb.AppendLine("<input type='button' tabindex='19' title='Clear'accesskey='c' style='width:100px;height:30px;top:-4px;' id='btnCanel' value='Clear[Alt+C]' class='NewButton'></div>")
             mSb.AppendLine("</div>")
@@ -1522,7 +1524,7 @@ Public Class HKAjaxRequest
         Dim dtLocD As New DataTable
         Dim dtRomSD As New DataTable
         Dim dtRomSDAct As New DataTable
-        Dim dtFlor As DataTable
+        Dim dtFlor As New DataTable
         Dim _dt As New DataTable
         Dim sbLoc As New StringBuilder
         Dim srWekOff As String
@@ -1644,7 +1646,8 @@ Public Class HKAjaxRequest
 
         Catch ex As Exception
 
-
+            Dim _strError As String = "Method : " & MethodBase.GetCurrentMethod().Name & " , Exception: " & ex.Message & " Exception Path : " & HttpContext.Current.Request.RawUrl
+            _GenFun.AddToLogFile(_strError, ex)
             GetDutyPlanEx = Nothing
 
         Finally
@@ -1889,7 +1892,6 @@ Public Class HKAjaxRequest
                         Case "H"
                             BcStatus = "Hold"
                             _statusInfo = "On Hold"
-                            renovationR = renovationR + 1
                         Case Else
                             _statusInfo = "Cleaned"
                             BcStatus = "Cleaned"

@@ -80,6 +80,7 @@ Public Class BedStatusTests
         Assert.Equal(1, SiteFixture.Summary(html, "Cleaned"))
         Assert.Equal(1, SiteFixture.Summary(html, "Not Ready"))
         Assert.Equal(1, SiteFixture.Summary(html, "Fumigation"))
+        Assert.Equal(0, SiteFixture.Summary(html, "Renovation"))
     End Sub
 
     <Fact>
@@ -108,6 +109,8 @@ Public Class BedStatusTests
         Assert.Equal(3, Regex.Matches(html, "class='lblBedNo'").Count)
         Assert.Contains("A-01</label>&nbsp;&nbsp;<label class='Employee' >BOB BROWN</label>", html)
         Assert.Contains("<input type='hidden' class='hidreq' value='1' /><input type='hidden' class='hidOncle' value='1' /><input type='hidden' class='hidAvai' value='1' />", html)
+        Assert.Contains("<input type='hidden' class='hidOncle' value='0' /><input type='hidden' class='hidAvai' value='0' /><input type='hidden' class='hidNotR' value='1' />",
+                        Site.Page("ReqType=RoomDisplay&nsCode=NS2&ShowDate="))
     End Sub
 End Class
 
@@ -194,6 +197,7 @@ Public Class DutyPlanTests
         Assert.Contains("title=' LOBBY'>LOBBY<", html)
         Assert.Contains("<option value='BD2'>A-02</option><option value='BD3'>A-03</option></select>", html)
         Assert.Contains(">A-01<input type='hidden'  value='BD1' class='hidRomCode'/>", html)
+        Assert.Contains("value='NO PLACES YET'", Site.Page("ReqType=Hk_DutyPlanRetrival&dpSlCode=P3&Mode=E"))
     End Sub
 
     <Fact>

@@ -17,7 +17,8 @@ INSERT INTO HK_CLEANREQ (BD_CODE, HL_CODE, REQ_DATE, CL_STATUS, REQ_STATUS) VALU
     (NULL, 'L4', '2026-12-16 09:00', 'R', 'A');
 INSERT INTO EMPMASTER VALUES ('E1', 'ANNA SMITH', 'Y', 'HK'), ('E2', 'ANDREW JONES', 'N', 'HK'), ('E3', 'BOB BROWN', 'Y', 'HK'), ('E4', 'ANITA NURSE', 'Y', 'NUR');
 INSERT INTO SHIFTMAST VALUES ('S1', 'MORNING'), ('S2', 'NIGHT');
-INSERT INTO HK_DUTYPLAN VALUES ('P1', '2026-12-01', '2026-12-31', 'DECEMBER PLAN', 'W'), ('P2', current_date, current_date, 'TODAY', 'D');
+INSERT INTO HK_DUTYPLAN VALUES ('P1', '2026-12-01', '2026-12-31', 'DECEMBER PLAN', 'W'), ('P2', current_date, current_date, 'TODAY', 'D'),
+    ('P3', '2027-01-01', '2027-01-31', 'NO PLACES YET', 'M');
 -- ANNA cleans the lobby on the 15th and 16th, and bed A-01 on the 14th only; BOB has bed A-01 on the 15th and 16th.
 INSERT INTO HK_DUTYPLANDETL VALUES ('P1', 'E1', 'S1', 'SUN', 'L1', 'B1', 'F1', NULL, NULL, '2026-12-15'),
     ('P1', 'E1', 'S1', 'SUN', 'L1', 'B1', 'F1', NULL, NULL, '2026-12-16'), ('P1', 'E1', 'S1', 'SUN', NULL, 'B1', 'F1', 'BD1', 'NS1', '2026-12-14'),
