@@ -130,10 +130,7 @@ Public Class HKAjaxRequest
     Private Sub NS_GetBedStatus(ByVal OutletCode As String, Optional ByVal nsCode As String = "")
         Dim _GenFun As New GenFunction
 
-        Dim _NurseStationdt As DataTable
         Dim _nsListDt As DataTable
-        Dim _BedStatusDt As DataTable
-        Dim _InPatient_BLL As InPatientBLL
         Dim mSb As StringBuilder
         Dim HK_BLL As HouseKeepingBLL
         Dim _SettingsBLL As SettingsBLL
@@ -142,19 +139,12 @@ Public Class HKAjaxRequest
 
         Try
             'Bed Status
-            Dim _ChildGender As String
-            Dim _ChildAge As String
             _nsListDt = New DataTable
-            _NurseStationdt = New DataTable
-            _BedStatusDt = New DataTable
-            _InPatient_BLL = New InPatientBLL
             mSb = New StringBuilder
             HK_BLL = New HouseKeepingBLL
             _SettingsBLL = New SettingsBLL
             _HospitalSettingsDto = New HospitalSettingsDto
 
-            _ChildGender = ""
-            _ChildAge = ""
 
             _HospitalSettingsDto = _SettingsBLL.GetHospitalSettings
 
@@ -226,24 +216,18 @@ Public Class HKAjaxRequest
 
     Private Sub RoomDisplay(ByVal NSCode As String, Optional ByVal ShowEmp As Boolean = False, Optional ByVal ShowDate As String = "")
         Dim _NurseStationDt As New DataTable
-        Dim _Rooms As New DataTable
         Dim _HouseKeepingBll As New HouseKeepingBLL
         Dim mSB As New StringBuilder
         Dim _GenFun As New GenFunction
         Dim testDate As Date
         Dim _ReturnString As String
         Dim _HalRomStatus As New DataTable
-        Dim j As Integer
-        Dim occupId As String
-        Dim hkRomCodeHid As Integer
         Dim BcStatus As String = ""
         mSB = New StringBuilder
 
-        Dim i As Integer
         Dim available As Integer
         Dim checkoutNotR As Integer
         Dim reqCount As Integer
-        Dim fumigationn As Integer
         Dim notReady As Integer
         Dim renovation As Integer
 
@@ -261,26 +245,18 @@ Public Class HKAjaxRequest
             End If
 
 
-            Dim _HallRomDt As DataTable
 
-            i = 0
             renovation = 0
-            fumigationn = 0
             notReady = 0
             checkoutNotR = 0
             available = 0
             reqCount = 0
-            occupId = 0
-            hkRomCodeHid = 0
             _ReturnString = ""
             _NurseStationDt = New DataTable
-            _Rooms = New DataTable
             _HouseKeepingBll = New HouseKeepingBLL
             _GenFun = New GenFunction
             _HalRomStatus = New DataTable
-            _HallRomDt = New DataTable
             _NurseStationDt = _HouseKeepingBll.GetBedDet("", NSCode, "")
-            Dim _BedClean As String = ""
             Dim _BedCallGy As String = ""
             If _NurseStationDt.Rows.Count > 0 Then
 
@@ -319,7 +295,6 @@ Public Class HKAjaxRequest
                             notReady = notReady + 1
                         Case "F"
                             BcStatus = "Fumigation"
-                            fumigationn = fumigationn + 1
                         Case "E"
                             BcStatus = "Renovation"
                             renovation = renovation + 1
@@ -592,25 +567,20 @@ Public Class HKAjaxRequest
 
     Private Sub GetLocations(Optional ByVal _buildCode As String = "", Optional ByVal _FlorCode As String = "", Optional ByVal _locCode As String = "", Optional ByVal showEmpStatus As String = "", Optional ByVal ShowDate As String = "")
         Dim _GenFun As New GenFunction
-        Dim whereC As String = ""
         Dim filterVal As String = ""
         Dim filterFlor As String = ""
         Dim filterLoc As String = ""
         Dim filterpart As String = ""
         Dim _HouseKeepingBLL As HouseKeepingBLL
         Dim _HospitalSettingsDto As New HospitalSettingsDto
-        Dim _InpatinetBll As New InPatientBLL
         Dim _ReturnString As String
         Dim mSb As New StringBuilder
-        Dim _defFac As FacilityDto
         Dim buildCount As Integer = 0
         Dim florCount As Integer = 0
         Dim _SettingsBLL As New SettingsBLL
-        Dim _HospitalSettingsDto2 As New HospitalSettingsDto
 
         Dim _buildName As String = ""
         Dim tempCondition As String = ""
-        Dim _bedCondition As String = ""
         Dim _bedCat As String = ""
         Dim formDate As Date
 
@@ -734,7 +704,6 @@ Public Class HKAjaxRequest
                                 _bedCat = "On Hold"
                                 _locStatus = "style='overflow:hidden'"
                         End Select
-                        Dim _OccupStatus As String = ""
 
                         Dim _Empname As String = ""
                         Dim _EmpFinal As String = ""
@@ -776,7 +745,6 @@ Public Class HKAjaxRequest
             mSb.AppendLine("</div>")
 
 
-            Dim ddlSelected As String = ""
             dt = New DataTable
             dt = _HouseKeepingBLL.RetriveHKLocation("", filterpart)
 
@@ -836,11 +804,8 @@ Public Class HKAjaxRequest
         Dim mSb As New StringBuilder
         Dim dtLocD As New DataTable
         Dim dtRomSD As New DataTable
-        Dim drBuild As DataTable
         Dim _dt As New DataTable
 
-        Dim srWekOff As String
-        srWekOff = ""
         Try
             mSb.AppendLine(" <div id='DivDashBoardOP1' class=' ' style='display:flex;width:auto;border: 1px solid #e4e4e4;padding:2px;height: 470px;background-color: rgba(255,255,255,.5);margin: 10px 10px 10px;'>")
             mSb.AppendLine(" <div id='EmployeeDiv'  class='LGBorder' style='width: 99%; margin-bottom: 0px;height: auto;top: 0px;min-height: 128PX;margin-right: 0px;'> ")
@@ -1036,13 +1001,9 @@ Public Class HKAjaxRequest
         Dim _ReturnString As String
         Dim mSb As New StringBuilder
 
-        Dim dtLocD As New DataTable
         Dim dtRomSD As New DataTable
         Dim dtFlor As DataTable
-        Dim _dt As New DataTable
         Dim sbLoc As New StringBuilder
-        Dim srWekOff As String
-        srWekOff = ""
         Dim _filter As String = ""
         Try
 
@@ -1131,7 +1092,6 @@ Public Class HKAjaxRequest
         Dim dt As DataTable
         Dim dt1 As DataTable
         Dim dt2 As DataTable
-        Dim dt3 As DataTable
         Dim dt4 As New DataTable
         '         ONLY EMP SHIFT WOFF ADD BUTTON
         Dim dtEmp As DataTable
@@ -1145,7 +1105,6 @@ Public Class HKAjaxRequest
         Dim drowMainDet As DataRow
         Dim drowLoc As DataRow
         Dim drowRom As DataRow
-        Dim drowEmp As DataRow
         Dim drowDateRemarks As DataRow
 
         dtEmp = New DataTable
@@ -1257,11 +1216,9 @@ Public Class HKAjaxRequest
         Dim _HouseKeepingBLL As HouseKeepingBLL
         Dim _ReturnString As String
         Dim mSb As New StringBuilder
-        Dim dtreturn As New DataTable
         Dim dt As New DataTable
         Dim dtLocD As New DataTable
         Dim dtRomSD As New DataTable
-        Dim dtFlSD As DataTable
         Dim _dt As New DataTable
         Dim _filter As String
         Dim srWekOff As String
@@ -1521,14 +1478,9 @@ Public Class HKAjaxRequest
         Dim _ReturnString As String
         Dim mSb As New StringBuilder
 
-        Dim dtLocD As New DataTable
         Dim dtRomSD As New DataTable
         Dim dtRomSDAct As New DataTable
         Dim dtFlor As New DataTable
-        Dim _dt As New DataTable
-        Dim sbLoc As New StringBuilder
-        Dim srWekOff As String
-        srWekOff = ""
         Dim _filter As String = ""
         Try
             If _dtmainDist.Rows.Count > 0 Then
@@ -1697,7 +1649,6 @@ Public Class HKAjaxRequest
     Private Sub HouseKeeping_Employees(ByVal deptCode As String, Optional ByVal sFilter As String = "", Optional ByVal desig As String = "", Optional ByVal senderName As String = "")
         Dim all_IBLL As New HouseKeepingBLL
         Dim _UText As String
-        Dim _Lbll As New LaundryBLL
         Dim mStr As New StringBuilder
         Dim dt As New DataTable
         _UText = ""
@@ -1741,28 +1692,14 @@ Public Class HKAjaxRequest
     End Sub
     Private Sub GetNsRoomFull(ByVal NScODE As String, Optional ByVal ShowEmp As Boolean = False, Optional ByVal ShowDate As String = "")
         Dim _GenFun As New GenFunction
-        Dim _nursingStBll As New NurseStationBLL
-        Dim _dtOutlets As DataTable
         Dim _dtBedStatus As DataTable
         Dim _dtBedDetail As DataTable
-        Dim _UtilityBll As New UtilityBLL
-        Dim _Ref_BLL As New Ref_BLL
-        Dim _InPatient_BLL As New InPatientBLL
-        Dim _Rooms As DataTable
         Dim _ReturnString As String
         Dim mSb As StringBuilder
-        Dim _CurDate As DateTime
-        Dim _defFac As FacilityDto
         Dim HK_BLL As HouseKeepingBLL
-        Dim _RoomCount As Integer
-        Dim _ChildGender As String
-        Dim _ChildAge As String
         Dim _SettingsBLL As SettingsBLL
         Dim _HospitalSettingsDto As New HospitalSettingsDto
         Dim targetDate As Date
-        Dim targetIsValid As Boolean
-        Dim roomIfCount As Integer = 0
-        Dim supervName As String = ""
         Dim _TempNs As String
         Dim requsedBed As Integer = 0
         Dim oncleaning As Integer = 0
@@ -1771,28 +1708,17 @@ Public Class HKAjaxRequest
         Dim fumigationR As Integer = 0
         Dim renovationR As Integer = 0
         Dim BcStatus As String = ""
-        Dim _dtLoc As New DataTable
-        Dim WillCleanFrom As String = ""
         Dim _statusInfo As String = ""
         Try
 
-            _dtOutlets = New DataTable
             _dtBedDetail = New DataTable
             _dtBedStatus = New DataTable
-            _InPatient_BLL = New InPatientBLL
-            _Rooms = New DataTable
             mSb = New StringBuilder
             HK_BLL = New HouseKeepingBLL
             _SettingsBLL = New SettingsBLL
             _HospitalSettingsDto = New HospitalSettingsDto
             _TempNs = ""
-            _RoomCount = 0
-            _ChildGender = ""
-            _ChildAge = ""
             Dim bedCount As Integer = 0
-            Dim hkrom As String = ""
-            Dim occupiandstatusHk As String = ""
-            Dim dtStHk As New DataTable
             Dim theremulti As Boolean
             If ShowDate.Trim.Length > 0 Then
                 If _GenFun.ConvertToDate(ShowDate, targetDate, "dd/MM/yyyy") = False Then
@@ -1802,7 +1728,7 @@ Public Class HKAjaxRequest
                     Exit Sub
                 End If
             Else
-                targetIsValid = DateTime.TryParseExact(Date.Now.ToString("dd/MM/yyyy", CultureInfo.InvariantCulture), "dd/MM/yyyy", CultureInfo.InvariantCulture, DateTimeStyles.AdjustToUniversal, targetDate)
+                DateTime.TryParseExact(Date.Now.ToString("dd/MM/yyyy", CultureInfo.InvariantCulture), "dd/MM/yyyy", CultureInfo.InvariantCulture, DateTimeStyles.AdjustToUniversal, targetDate)
 
             End If
             _HospitalSettingsDto = _SettingsBLL.GetHospitalSettings
@@ -1842,8 +1768,6 @@ Public Class HKAjaxRequest
                     Dim _Status As String
                     Dim _StatReqDate As String = ""
                     Dim _StatReqTime As String = ""
-                    Dim HouseKeepPdoby As Integer
-                    occupiandstatusHk = ""
 
                     _Status = ""
 
@@ -1929,7 +1853,6 @@ Public Class HKAjaxRequest
 
                     BcStatus = ""
 
-                    WillCleanFrom = ""
                 Next
 
                 mSb.AppendLine("<input type='hidden' class='nsDesc' value='" & _TempNs & "' />" & "<input type='hidden' class='hidreq' value='" & requsedBed & "' />" & "<input type='hidden' class='hidOncle' value='" & oncleaning & "' />" & "<input type='hidden' class='hidAvai' value='" & Availableel & "' />" & "<input type='hidden' class='hidNotR' value='" & NotRadey & "' />")

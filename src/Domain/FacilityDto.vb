@@ -1,5 +1,0 @@
-Namespace Cylaza.Sysatro.CAS.Domain
-    ''' <summary>A facility of the hospital.</summary>
-    Public Class FacilityDto
-    End Class
-End Namespace
