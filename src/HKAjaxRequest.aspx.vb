@@ -54,13 +54,13 @@ Public Class HKAjaxRequest
                     Case "HK-BSLegend"
                         GetLegends("BS")
                     Case "HK-LSLegend"
-                        Dim _iftemp As String = ""
+                        Dim _frmForm As String = ""
                         If Not IsNothing(Request("loc")) Then
-                            _iftemp = "loc"
+                            _frmForm = "loc"
                         Else
-                            _iftemp = ""
+                            _frmForm = ""
                         End If
-                        GetLegends("LS", _iftemp)
+                        GetLegends("LS", _frmForm)
                     Case "LocationStatus"
                         If Request("BldCod") <> "0" Then
                             BuildingCode = Request("BldCod")
@@ -119,9 +119,9 @@ Public Class HKAjaxRequest
         Dim _returnString As String
         Dim _ouCode As String = ouCode.Trim
         _dt = _NurseStationBll.GetOutlets(_ouCode, "H", "", "")
-        Dim _ouNaem As String = ""
-        _ouNaem = _dt.Rows(0).Item("OUC_DESC").ToString
-        mSb.AppendLine("<p style='border-radius: 10px; background-color: rgb(141, 143, 134); color: white; font-size: 10px;'>" & _ouNaem & "</p>")
+        Dim _ouName As String = ""
+        _ouName = _dt.Rows(0).Item("OUC_DESC").ToString
+        mSb.AppendLine("<p style='border-radius: 10px; background-color: rgb(141, 143, 134); color: white; font-size: 10px;'>" & _ouName & "</p>")
 
         _returnString = mSb.ToString
         Return _returnString
@@ -226,7 +226,7 @@ Public Class HKAjaxRequest
         mSB = New StringBuilder
 
         Dim available As Integer
-        Dim checkoutNotR As Integer
+        Dim onCleaning As Integer
         Dim reqCount As Integer
         Dim notReady As Integer
         Dim renovation As Integer
@@ -248,7 +248,7 @@ Public Class HKAjaxRequest
 
             renovation = 0
             notReady = 0
-            checkoutNotR = 0
+            onCleaning = 0
             available = 0
             reqCount = 0
             _ReturnString = ""
@@ -257,11 +257,11 @@ Public Class HKAjaxRequest
             _GenFun = New GenFunction
             _HalRomStatus = New DataTable
             _NurseStationDt = _HouseKeepingBll.GetBedDet("", NSCode, "")
-            Dim _BedCallGy As String = ""
+            Dim _BedOccupied As Boolean
             If _NurseStationDt.Rows.Count > 0 Then
 
                 For Each orow As DataRow In _NurseStationDt.Rows
-                    _BedCallGy = IIf(orow("BDC_OCCUP").ToString = "O", True, False)
+                    _BedOccupied = orow("BDC_OCCUP").ToString = "O"
                     _HalRomStatus.Clear()
                     _HalRomStatus = _HouseKeepingBll.GetBedClStatus(orow("BD_CODE"))
                     Dim _Status As String
@@ -285,7 +285,7 @@ Public Class HKAjaxRequest
                             reqCount = reqCount + 1
                         Case "O"
                             BcStatus = "OnCleaning"
-                            checkoutNotR = checkoutNotR + 1
+                            onCleaning = onCleaning + 1
                         Case "C"
                             BcStatus = "Available"
                             available = available + 1
@@ -303,7 +303,7 @@ Public Class HKAjaxRequest
 
                     End Select
                     Dim _OccupStatus As String = ""
-                    If _BedCallGy Then
+                    If _BedOccupied Then
                         _OccupStatus = "<span class='OccupaidStatus'>O</span>"
                     Else
                         _OccupStatus = ""
@@ -326,7 +326,7 @@ Public Class HKAjaxRequest
 
                     BcStatus = ""
                 Next
-                mSB.AppendLine("<input type='hidden' class='hidreq' value='" & reqCount & "' />" & "<input type='hidden' class='hidOncle' value='" & checkoutNotR & "' />" & "<input type='hidden' class='hidAvai' value='" & available & "' />" & "<input type='hidden' class='hidNotR' value='" & notReady & "' />")
+                mSB.AppendLine("<input type='hidden' class='hidreq' value='" & reqCount & "' />" & "<input type='hidden' class='hidOncle' value='" & onCleaning & "' />" & "<input type='hidden' class='hidAvai' value='" & available & "' />" & "<input type='hidden' class='hidNotR' value='" & notReady & "' />")
                 mSB.AppendLine("</div>")
             Else
                 mSB.AppendLine("<div style='color: white;'><label>Currently No Bed is In this Nursing Station</label></div> ")
@@ -709,10 +709,10 @@ Public Class HKAjaxRequest
                         Dim _EmpFinal As String = ""
 
                         If showEmpStatus.Trim.Length > 0 Then
-                            Dim _norsEmp As New DataTable
+                            Dim _locEmp As New DataTable
 
-                            _norsEmp = _HouseKeepingBLL.GetEmployeBasedLocPlanDetail(" AND HK_DUTYPLANDETL.DPD_SDATE=TO_DATE('" & formDate.ToString("dd/MM/yyyy", CultureInfo.InvariantCulture) & "','dd/MM/yyyy') AND HK_DUTYPLANDETL.HL_CODE='" & _orow2("HL_CODE").ToString.Trim & "'")
-                            For Each _RowLos As DataRow In _norsEmp.Rows
+                            _locEmp = _HouseKeepingBLL.GetEmployeBasedLocPlanDetail(" AND HK_DUTYPLANDETL.DPD_SDATE=TO_DATE('" & formDate.ToString("dd/MM/yyyy", CultureInfo.InvariantCulture) & "','dd/MM/yyyy') AND HK_DUTYPLANDETL.HL_CODE='" & _orow2("HL_CODE").ToString.Trim & "'")
+                            For Each _RowLos As DataRow In _locEmp.Rows
                                 _Empname = _Empname & _RowLos("EMC_NAME").ToString.Trim & ","
                             Next
 
@@ -1087,7 +1087,7 @@ Public Class HKAjaxRequest
 
     End Sub
 
-    Private Sub RetriveDutyPlan(Optional ByVal pram As String = "", Optional ByVal Mode As String = "")
+    Private Sub RetriveDutyPlan(Optional ByVal dpSlCode As String = "", Optional ByVal Mode As String = "")
         Dim _HouseKeepingBLL As New HouseKeepingBLL
         Dim dt As DataTable
         Dim dt1 As DataTable
@@ -1120,19 +1120,19 @@ Public Class HKAjaxRequest
         drowDateRemarks = dtDateReMarkDetl.NewRow
 
 
-        Dim _holidayPlan As HK_DutyPlanDto
-        Dim _holidayPlanDetl As HK_DutyPlanDetailDto
-        _holidayPlan = _HouseKeepingBLL.GetDutyPlan(pram.Trim)
-        drowDateRemarks("FrmDate") = _holidayPlan.FromDate
-        drowDateRemarks("ToDate") = _holidayPlan.ToDate
-        drowDateRemarks("REmarks") = _holidayPlan.Remarks
-        drowDateRemarks("SH_Type") = _holidayPlan.SheduleType
+        Dim _dutyPlanDto As HK_DutyPlanDto
+        Dim _dutyPlanDetl As HK_DutyPlanDetailDto
+        _dutyPlanDto = _HouseKeepingBLL.GetDutyPlan(dpSlCode.Trim)
+        drowDateRemarks("FrmDate") = _dutyPlanDto.FromDate
+        drowDateRemarks("ToDate") = _dutyPlanDto.ToDate
+        drowDateRemarks("REmarks") = _dutyPlanDto.Remarks
+        drowDateRemarks("SH_Type") = _dutyPlanDto.SheduleType
         dtDateReMarkDetl.Rows.Add(drowDateRemarks)
         dtDateReMarkDetl.AcceptChanges()
 
-        Dim _holidayPlanDetls As New List(Of HK_DutyPlanDetailDto)()
-        For Each _holidayPlanDetl In _holidayPlan.DPDetailsList
-            _holidayPlanDetls.Add(_holidayPlanDetl)
+        Dim _dutyPlanDetls As New List(Of HK_DutyPlanDetailDto)()
+        For Each _dutyPlanDetl In _dutyPlanDto.DPDetailsList
+            _dutyPlanDetls.Add(_dutyPlanDetl)
         Next
 
         dtEmp.Columns.Add("ECode", GetType(String))
@@ -1153,36 +1153,36 @@ Public Class HKAjaxRequest
         dtMaindetl.Columns.Add("FlCode", GetType(String))
 
 
-        For Each objHolidayDetl As HK_DutyPlanDetailDto In _holidayPlanDetls
+        For Each objDutyPlanDetl As HK_DutyPlanDetailDto In _dutyPlanDetls
 
-            Dim _holidayDetl As HK_DutyPlanDetailDto = objHolidayDetl
+            Dim _dutyDetl As HK_DutyPlanDetailDto = objDutyPlanDetl
             drow = dtEmp.NewRow
-            drow("ECode") = _holidayDetl.EmployeeCode
-            drow("ShCode") = _holidayDetl.ShiftCode
-            drow("WekCode") = _holidayDetl.sWeakelyOff
+            drow("ECode") = _dutyDetl.EmployeeCode
+            drow("ShCode") = _dutyDetl.ShiftCode
+            drow("WekCode") = _dutyDetl.sWeakelyOff
             dtEmp.Rows.Add(drow)
             dtEmp.AcceptChanges()
-            If _holidayDetl.HospLocationCode.ToString.Trim.Length > 0 Then
+            If _dutyDetl.HospLocationCode.ToString.Trim.Length > 0 Then
                 drowLoc = dtLoc.NewRow
-                drowLoc("LocCode") = _holidayDetl.HospLocationCode
-                drowLoc("BlCode") = _holidayDetl.sBldCode
-                drowLoc("FlCode") = _holidayDetl.sFlCode
+                drowLoc("LocCode") = _dutyDetl.HospLocationCode
+                drowLoc("BlCode") = _dutyDetl.sBldCode
+                drowLoc("FlCode") = _dutyDetl.sFlCode
                 dtLoc.Rows.Add(drowLoc)
                 dtLoc.AcceptChanges()
             End If
 
-            If _holidayDetl.BedCode.Trim.Length > 0 And _holidayDetl.NSCode.Trim.Length > 0 Then
+            If _dutyDetl.BedCode.Trim.Length > 0 And _dutyDetl.NSCode.Trim.Length > 0 Then
                 drowRom = dtRom.NewRow
-                drowRom("Rcode") = _holidayDetl.BedCode
-                drowRom("BlCode") = _holidayDetl.sBldCode
-                drowRom("FlCode") = _holidayDetl.sFlCode
-                drowRom("NsCode") = _holidayDetl.NSCode
+                drowRom("Rcode") = _dutyDetl.BedCode
+                drowRom("BlCode") = _dutyDetl.sBldCode
+                drowRom("FlCode") = _dutyDetl.sFlCode
+                drowRom("NsCode") = _dutyDetl.NSCode
                 dtRom.Rows.Add(drowRom)
                 dtRom.AcceptChanges()
             End If
             drowMainDet = dtMaindetl.NewRow
-            drowMainDet("BlCode") = _holidayDetl.sBldCode
-            drowMainDet("FlCode") = _holidayDetl.sFlCode
+            drowMainDet("BlCode") = _dutyDetl.sBldCode
+            drowMainDet("FlCode") = _dutyDetl.sFlCode
             dtMaindetl.Rows.Add(drowMainDet)
             dtMaindetl.AcceptChanges()
 
@@ -1647,13 +1647,13 @@ Public Class HKAjaxRequest
 
     End Sub
     Private Sub HouseKeeping_Employees(ByVal deptCode As String, Optional ByVal sFilter As String = "", Optional ByVal desig As String = "", Optional ByVal senderName As String = "")
-        Dim all_IBLL As New HouseKeepingBLL
+        Dim _HouseKeepingBLL As New HouseKeepingBLL
         Dim _UText As String
         Dim mStr As New StringBuilder
         Dim dt As New DataTable
         _UText = ""
         Try
-            dt = all_IBLL.GetEmployee("HK", "", "and nvl(EMPMASTER.EMC_STATUS,'N')='Y' and upper(EMC_NAME) like '" & sFilter.ToUpper.Replace("'", "''") & "%'")
+            dt = _HouseKeepingBLL.GetEmployee("HK", "", "and nvl(EMPMASTER.EMC_STATUS,'N')='Y' and upper(EMC_NAME) like '" & sFilter.ToUpper.Replace("'", "''") & "%'")
             If dt.Rows.Count > 0 Then
                 mStr.AppendLine("<Ul>")
             Else
@@ -1690,7 +1690,7 @@ Public Class HKAjaxRequest
 
         End Try
     End Sub
-    Private Sub GetNsRoomFull(ByVal NScODE As String, Optional ByVal ShowEmp As Boolean = False, Optional ByVal ShowDate As String = "")
+    Private Sub GetNsRoomFull(ByVal NSCode As String, Optional ByVal ShowEmp As Boolean = False, Optional ByVal ShowDate As String = "")
         Dim _GenFun As New GenFunction
         Dim _dtBedStatus As DataTable
         Dim _dtBedDetail As DataTable
@@ -1701,10 +1701,10 @@ Public Class HKAjaxRequest
         Dim _HospitalSettingsDto As New HospitalSettingsDto
         Dim targetDate As Date
         Dim _TempNs As String
-        Dim requsedBed As Integer = 0
+        Dim requested As Integer = 0
         Dim oncleaning As Integer = 0
-        Dim Availableel As Integer = 0
-        Dim NotRadey As Integer = 0
+        Dim available As Integer = 0
+        Dim notReady As Integer = 0
         Dim fumigationR As Integer = 0
         Dim renovationR As Integer = 0
         Dim BcStatus As String = ""
@@ -1719,7 +1719,7 @@ Public Class HKAjaxRequest
             _HospitalSettingsDto = New HospitalSettingsDto
             _TempNs = ""
             Dim bedCount As Integer = 0
-            Dim theremulti As Boolean
+            Dim _BedOccupied As Boolean
             If ShowDate.Trim.Length > 0 Then
                 If _GenFun.ConvertToDate(ShowDate, targetDate, "dd/MM/yyyy") = False Then
                     mSb.AppendLine("<p>Worng Date Format!</p>")
@@ -1738,9 +1738,9 @@ Public Class HKAjaxRequest
             mSb.AppendLine("<div class='DivDashContainer'  style='overflow-x: hidden;'>")
 
             mSb.AppendLine("<input type='text' name='search' class='input_single dispNone' placeholder='Search'>")
-            theremulti = False
-            If NScODE.Trim.Length > 0 Then
-                _dtBedDetail = HK_BLL.GetBedDet("", NScODE, "")
+            _BedOccupied = False
+            If NSCode.Trim.Length > 0 Then
+                _dtBedDetail = HK_BLL.GetBedDet("", NSCode, "")
             Else
                 _dtBedDetail = HK_BLL.GetBedDet("", "", "")
             End If
@@ -1762,7 +1762,7 @@ Public Class HKAjaxRequest
 
                     _dtBedStatus = HK_BLL.GetBedClStatus(_ndRow("BD_CODE"))
 
-                    theremulti = IIf(_ndRow("BDC_OCCUP").ToString = "O", True, False)
+                    _BedOccupied = _ndRow("BDC_OCCUP").ToString = "O"
 
 
                     Dim _Status As String
@@ -1791,7 +1791,7 @@ Public Class HKAjaxRequest
                         Case "R"
                             BcStatus = "Requested"
                             _statusInfo = "Requested"
-                            requsedBed = requsedBed + 1
+                            requested = requested + 1
                         Case "O"
                             BcStatus = "OnCleaning"
                             _statusInfo = "On Cleaning"
@@ -1799,12 +1799,12 @@ Public Class HKAjaxRequest
                         Case "C"
                             BcStatus = "Available"
                             _statusInfo = "Available"
-                            Availableel = Availableel + 1
+                            available = available + 1
                             _Bedclassremove = "style='color:black ! important'"
                         Case "N"
                             BcStatus = "NotReady"
                             _statusInfo = "Not Ready"
-                            NotRadey = NotRadey + 1
+                            notReady = notReady + 1
                         Case "F"
                             BcStatus = "Fumigation"
                             _statusInfo = "Fumigation"
@@ -1819,11 +1819,11 @@ Public Class HKAjaxRequest
                         Case Else
                             _statusInfo = "Cleaned"
                             BcStatus = "Cleaned"
-                            Availableel = Availableel + 1
+                            available = available + 1
 
                     End Select
                     Dim _OccupStatus As String = ""
-                    If theremulti Then
+                    If _BedOccupied Then
                         _OccupStatus = "<span class='OccupaidStatus'>O</span>"
                     Else
                         _OccupStatus = ""
@@ -1855,7 +1855,7 @@ Public Class HKAjaxRequest
 
                 Next
 
-                mSb.AppendLine("<input type='hidden' class='nsDesc' value='" & _TempNs & "' />" & "<input type='hidden' class='hidreq' value='" & requsedBed & "' />" & "<input type='hidden' class='hidOncle' value='" & oncleaning & "' />" & "<input type='hidden' class='hidAvai' value='" & Availableel & "' />" & "<input type='hidden' class='hidNotR' value='" & NotRadey & "' />")
+                mSb.AppendLine("<input type='hidden' class='nsDesc' value='" & _TempNs & "' />" & "<input type='hidden' class='hidreq' value='" & requested & "' />" & "<input type='hidden' class='hidOncle' value='" & oncleaning & "' />" & "<input type='hidden' class='hidAvai' value='" & available & "' />" & "<input type='hidden' class='hidNotR' value='" & notReady & "' />")
 
                 mSb.AppendLine("</div>")
             Else
@@ -1879,7 +1879,7 @@ Public Class HKAjaxRequest
             mSb.AppendLine("      <!-- Summary Values and Notes -->         ")
             mSb.AppendLine("   <div/>")
             mSb.AppendLine("     <div class='SummaryMain'>       ")
-            mSb.AppendLine("     	<div class='SummaryCount'><label class='lblRequested'>" & requsedBed & "</label></div>")
+            mSb.AppendLine("     	<div class='SummaryCount'><label class='lblRequested'>" & requested & "</label></div>")
             mSb.AppendLine("         <div class='SummaryNote'>Requested</div>          ")
             mSb.AppendLine("     </div>")
 
@@ -1888,11 +1888,11 @@ Public Class HKAjaxRequest
             mSb.AppendLine("         <div class='SummaryNote'>On Cleaning</div>          ")
             mSb.AppendLine("     </div>")
             mSb.AppendLine("     <div class='SummaryMain'>       ")
-            mSb.AppendLine("     	<div class='SummaryCount'><label class='lblAvailable'>" & Availableel & "</label></div>")
+            mSb.AppendLine("     	<div class='SummaryCount'><label class='lblAvailable'>" & available & "</label></div>")
             mSb.AppendLine("         <div class='SummaryNote'>Cleaned</div>          ")
             mSb.AppendLine("     </div>")
             mSb.AppendLine("     <div class='SummaryMain'>       ")
-            mSb.AppendLine("     	<div class='SummaryCount'><label class='lblNotReady'>" & NotRadey & "</label></div>")
+            mSb.AppendLine("     	<div class='SummaryCount'><label class='lblNotReady'>" & notReady & "</label></div>")
             mSb.AppendLine("         <div class='SummaryNote'>Not Ready</div>          ")
             mSb.AppendLine("     <div class='SummaryMain'>       ")
             mSb.AppendLine("     	<div class='SummaryCount'><label class='lblNotReady'>" & fumigationR & "</label></div>")
@@ -1921,19 +1921,19 @@ Public Class HKAjaxRequest
 
     Private Sub HK_GetDEPT_NSnames(ByVal sFilter As String, ByVal senderName As String)
 
-        Dim all_IBLL As HouseKeepingBLL
+        Dim _HouseKeepingBLL As HouseKeepingBLL
         Dim _UText As String = ""
         Dim mStr As New StringBuilder
         Dim dt As DataTable
         dt = New DataTable
 
-        all_IBLL = New HouseKeepingBLL
+        _HouseKeepingBLL = New HouseKeepingBLL
 
         Try
             sFilter = sFilter.ToUpper
 
 
-            dt = all_IBLL.GetNursingStationHK(sFilter, "Y")
+            dt = _HouseKeepingBLL.GetNursingStationHK(sFilter, "Y")
             If dt.Rows.Count > 0 Then
                 mStr.AppendLine("<Ul>")
             End If
