@@ -945,7 +945,7 @@ Public Class HKAjaxRequest
             'Floor
             dtRomSD = New DataTable
             Dim _filter As String = ""
-            _filter = " AND BUILD_CODE='" & dtLocD.Rows.Item(0).Item("BUILD_CODE").ToString.Trim.Trim & "' "
+            _filter = " AND BUILD_CODE='" & dtLocD.Rows.Item(0).Item("BUILD_CODE").ToString.Trim & "' "
             dtRomSD = _HouseKeepingBLL.RetriveBuildingFloor(_filter)
 
             mSb.AppendLine("<div id='DivFloorCmb' style='  margin-left: 0PX;    margin-top: 0PX; top: 3px;'><select name='cmbFloorF' id='cmbFloorF' tabindex='12' runat='server' style='text-align:left; width:81%;margin-top: -3px;' class='cmbFloorF StyleCombo' >")
@@ -1121,7 +1121,6 @@ Public Class HKAjaxRequest
 
 
         Dim _dutyPlanDto As HK_DutyPlanDto
-        Dim _dutyPlanDetl As HK_DutyPlanDetailDto
         _dutyPlanDto = _HouseKeepingBLL.GetDutyPlan(dpSlCode.Trim)
         drowDateRemarks("FrmDate") = _dutyPlanDto.FromDate
         drowDateRemarks("ToDate") = _dutyPlanDto.ToDate
@@ -1129,11 +1128,6 @@ Public Class HKAjaxRequest
         drowDateRemarks("SH_Type") = _dutyPlanDto.SheduleType
         dtDateReMarkDetl.Rows.Add(drowDateRemarks)
         dtDateReMarkDetl.AcceptChanges()
-
-        Dim _dutyPlanDetls As New List(Of HK_DutyPlanDetailDto)()
-        For Each _dutyPlanDetl In _dutyPlanDto.DPDetailsList
-            _dutyPlanDetls.Add(_dutyPlanDetl)
-        Next
 
         dtEmp.Columns.Add("ECode", GetType(String))
         dtEmp.Columns.Add("ShCode", GetType(String))
@@ -1153,9 +1147,7 @@ Public Class HKAjaxRequest
         dtMaindetl.Columns.Add("FlCode", GetType(String))
 
 
-        For Each objDutyPlanDetl As HK_DutyPlanDetailDto In _dutyPlanDetls
-
-            Dim _dutyDetl As HK_DutyPlanDetailDto = objDutyPlanDetl
+        For Each _dutyDetl As HK_DutyPlanDetailDto In _dutyPlanDto.DPDetailsList
             drow = dtEmp.NewRow
             drow("ECode") = _dutyDetl.EmployeeCode
             drow("ShCode") = _dutyDetl.ShiftCode
@@ -1420,7 +1412,7 @@ Public Class HKAjaxRequest
 
             dtRomSD = New DataTable
             _filter = ""
-            _filter = " AND BUILD_CODE='" & dtLocD.Rows.Item(0).Item("BUILD_CODE").ToString.Trim.Trim & "' "
+            _filter = " AND BUILD_CODE='" & dtLocD.Rows.Item(0).Item("BUILD_CODE").ToString.Trim & "' "
             dtRomSD = _HouseKeepingBLL.RetriveBuildingFloor(_filter)
 
             mSb.AppendLine("<div id='DivFloorCmb' style=' margin-left: 0%;   margin-top: 0%; top: 0px;'><select name='cmbFloorF' id='cmbFloorF' tabindex='12' runat='server' style='text-align:left; width:81%; margin-left: 0px;' class='cmbFloorF StyleCombo' >")
